@@ -18,7 +18,7 @@ Partial Public Class Main
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Friend WithEvents Button1 As System.Windows.Forms.Button
 
-    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' The arrow text tracks whether the form is widened, so each click undoes the previous
         ' 200-pixel change.
         If Button1.Text = ">>" Then
@@ -31,7 +31,7 @@ Partial Public Class Main
 
         End If
     End Sub
-    Private Sub SilentToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SilentToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SilentToolStripMenuItem.Click
         If silence = True Then
             silence = False
 
@@ -41,50 +41,50 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         ' Moves by 2 units, which is 1/16 of a block in the 1/32-block scale makeobj uses.
         myx = myx + 2
         Me.Refresh()
     End Sub
 
-    Private Sub DomainUpDown1_SelectedItemChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DomainUpDown1_SelectedItemChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DomainUpDown1.SelectedItemChanged
         ' Relies on implicit String-to-Integer conversion, so the list items must be numeric text.
         myh = DomainUpDown1.Text
         Me.Refresh()
     End Sub
 
-    Private Sub DomainUpDown2_SelectedItemChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DomainUpDown2_SelectedItemChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DomainUpDown2.SelectedItemChanged
         myp = DomainUpDown2.Text
         Me.Refresh()
     End Sub
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         myx = myx - 2
         Me.Refresh()
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
 
         myy = myy - 2
         Me.Refresh()
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         myy = myy + 2
         Me.Refresh()
     End Sub
 
-    Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         myz = myz + 2
         Me.Refresh()
     End Sub
 
-    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
         myz = myz - 2
         Me.Refresh()
     End Sub
 
-    Private Sub ChatLoggingToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ChatLoggingToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ChatLoggingToolStripMenuItem.Click
         If logging = False Then
             ChatLoggingToolStripMenuItem.Checked = True
             logging = True
@@ -97,7 +97,7 @@ Partial Public Class Main
             Me.log("---- End Chat Log ----")
         End If
     End Sub
-    Private Sub ListBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ListBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pList.Click
         ' Appends the selected player name to whatever is already typed in the console.
         If (Not (pList.SelectedItem = Nothing)) Then
             Console.Text = (Console.Text + pList.SelectedItem)
@@ -108,7 +108,7 @@ Partial Public Class Main
     ''' added to admins, once only, and the text is framed like a chat line "name: text". Anything
     ''' else is sent as chat.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         Dim cmd As String
         cmd = vbscript.Eval("cmd")
         If Console.Text.StartsWith(cmd) = True Then
@@ -123,18 +123,18 @@ Partial Public Class Main
             Console.Clear()
         End If
     End Sub
-    Private Sub ConnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ConnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectToolStripMenuItem.Click
         Settings.Show()
         Settings.TabControl1.SelectedIndex = 1
     End Sub
 
-    Private Sub ReconnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ReconnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReconnectToolStripMenuItem.Click
         ' Closing first lets the same socket connect again with its existing settings.
         Socket.Close()
         Socket.Connect()
     End Sub
 
-    Private Sub DisconnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DisconnectToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DisconnectToolStripMenuItem.Click
         Socket.Close()
     End Sub
 
@@ -456,19 +456,19 @@ Partial Public Class Main
                                     ' 32 gives block coordinates. For example, x=320 with layer 1
                                     ' gives block x=11. Each row steps one block down in the third
                                     ' coordinate, and columns run along the second.
-                                    placeblock(CShort(xx / 32 + layer), CShort(yy / 32 + xs), CShort(zz / 32 - blocknumber), materials(1), False, True)
+                                    placeblock(CShort(xx \ 32 + layer), CShort(yy \ 32 + xs), CShort(zz \ 32 - blocknumber), materials(1), False, True)
                                 Else
                                     ' In flip mode, columns run along the first coordinate and
                                     ' layers step along the negative second coordinate.
-                                    placeblock(CShort(xx / 32 + xs), CShort(yy / 32 - layer), CShort(zz / 32 - blocknumber), materials(1), False, True)
+                                    placeblock(CShort(xx \ 32 + xs), CShort(yy \ 32 - layer), CShort(zz \ 32 - blocknumber), materials(1), False, True)
                                 End If
                             Case Else
 
 
                                 If flip = False Then
-                                    placeblock(CShort(xx / 32 + layer), CShort(yy / 32 + xs), CShort(zz / 32 - blocknumber), materials(CType(text.Substring(xs, 1), Integer)), False, True)
+                                    placeblock(CShort(xx \ 32 + layer), CShort(yy \ 32 + xs), CShort(zz \ 32 - blocknumber), materials(CType(text.Substring(xs, 1), Integer)), False, True)
                                 Else
-                                    placeblock(CShort(xx / 32 + xs), CShort(yy / 32 - layer), CShort(zz / 32 - blocknumber), materials(CType(text.Substring(xs, 1), Integer)), False, True)
+                                    placeblock(CShort(xx \ 32 + xs), CShort(yy \ 32 - layer), CShort(zz \ 32 - blocknumber), materials(CType(text.Substring(xs, 1), Integer)), False, True)
 
                                 End If
 
@@ -522,7 +522,7 @@ theend:
     ''' <summary>
     ''' One-shot: the timer disables itself after announcing, so this runs once per enable.
     ''' </summary>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         SendMessage("&aJoining disabled")
         SendMessage("&4BEGIN FIRE")
         joining = False
@@ -531,7 +531,7 @@ theend:
     End Sub
 
 
-    Private Sub keeper_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub keeper_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles keeper.Tick
         keepalive = True
     End Sub
 
@@ -572,6 +572,13 @@ theend:
         Dim text As String = ""
 
         Do
+            If file.EndOfStream = True Then
+                name = settings + name
+                SaveSetting("SH", "Minebot", "mods", name)
+                loadmodules(False)
+                file.Close()
+                Exit Sub
+            End If
             Try
                 text = file.ReadLine
             Catch ex As Exception
@@ -583,13 +590,6 @@ theend:
                 file.Close()
                 Exit Sub
             End Try
-            If file.EndOfStream = True Then
-                name = settings + name
-                SaveSetting("SH", "Minebot", "mods", name)
-                loadmodules(False)
-                file.Close()
-                Exit Sub
-            End If
             If text.StartsWith("#") Then
 
             ElseIf text.Substring(0, 7) = "script@" Then

@@ -2,8 +2,8 @@ Imports System.IO
 Partial Public Class Main
     Inherits System.Windows.Forms.Form
 
-    Public players As List(Of player)
-    Public blox As List(Of String)
+    Public players As New List(Of player)
+    Public blox As New List(Of String)
     Public x1, x2, y1, y2, z1, z2 As Integer
     Public port As Integer
     Public sname As String
@@ -14,7 +14,6 @@ Partial Public Class Main
     Public last As Integer
 
 
-    Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal msg As Int32, ByVal wParam As Int32, ByVal lParam As Int32) As Int32
     Sub closejail()
         If jails.Count = 0 Then
             updatebox("No Jails", Color.Red, False)
@@ -105,7 +104,7 @@ Partial Public Class Main
 
     ''' <summary>
     ''' type 0 gives free-for-all (mode 0). Any other value gives red against blue (mode 1). Player
-    ''' stats are reset, but team totals and the alternation flag are not.
+    ''' stats and team totals are reset, but the alternation flag is not.
     ''' </summary>
     Sub start_tourney(ByVal type As Integer)
         For Each row In players
@@ -119,6 +118,8 @@ Partial Public Class Main
 
 
         Next
+        blueteam = 0
+        redteam = 0
         tourney = True
         joining = True
         SendMessage("&aCannon war tourney has begun, type !join to join. You have 30 seconds to join.")
@@ -344,7 +345,7 @@ Partial Public Class Main
         blox.Clear()
     End Sub
 
-    Private Sub IrcToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub IrcToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IrcToolStripMenuItem.Click
         server = InputBox("Enter IRC server", "Irc Server", server)
         ' Assigning the reply to an Integer throws if the entered port is not numeric.
         ircport = InputBox("Enter IRC port", "Irc port", ircport)
@@ -354,7 +355,7 @@ Partial Public Class Main
         SaveSetting("SH", "Minebot", "IrcC", channel)
     End Sub
 
-    Private Sub ircsock_Connected(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockConnectedEventArgs)
+    Private Sub ircsock_Connected(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockConnectedEventArgs) Handles ircsock.Connected
         ' IRC registration (NICK, then USER) comes before JOIN, because the server refuses to join
         ' a channel for an unregistered client.
         send("NICK " & bname)

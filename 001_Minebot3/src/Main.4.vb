@@ -6,7 +6,6 @@ Partial Public Class Main
     Inherits System.Windows.Forms.Form
     Private irc As Integer
     Friend WithEvents ircsock As Winsock_Orcas.Winsock
-    Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
     Public Function isalpha(ByVal letter As String)
         'This function checks if a character is in the alphabet. It is not case-sensitive
@@ -42,7 +41,7 @@ Partial Public Class Main
         Return False
     End Function
     Public wat As Integer
-    Private Sub ircsock_DataArrival(ByVal sender As System.Object, ByVal e As Winsock_Orcas.WinsockDataArrivalEventArgs)
+    Private Sub ircsock_DataArrival(ByVal sender As System.Object, ByVal e As Winsock_Orcas.WinsockDataArrivalEventArgs) Handles ircsock.DataArrival
         Dim data = ircsock.Get(Of String)
         Dim person As String = ""
         Dim message As String = ""
@@ -125,7 +124,6 @@ Partial Public Class Main
         Dim zloop As Integer
         Dim newxc As Integer
         Dim newyc As Integer
-        Dim newzc As Integer
         Dim index As Integer
         Dim xadd As Integer
         Dim yadd As Integer
@@ -157,12 +155,9 @@ Partial Public Class Main
             hz = z2
             lz = z1
         End If
-        xc = hx - lx
-        yc = hy - ly
-        zc = hz - lz
-        If xc = 0 Then xc = 1
-        If yc = 0 Then yc = 1
-        If zc = 0 Then zc = 1
+        xc = hx - lx + 1
+        yc = hy - ly + 1
+        zc = hz - lz + 1
         xadd = lx
         yadd = ly
         zadd = lz
@@ -179,40 +174,33 @@ Partial Public Class Main
                 Next
             Next
         Next
-        Select Case wat
-            Case 90
-
-            Case 180
-                newxc = 0
-                newyc = 0
-                newzc = 0
-                For x As Integer = xc To 0 Step -1
-                    For y As Integer = yc To 0 Step -1
-                        For z As Integer = zc To 0 Step -1
-                            Dim asc_ind As Integer = (newzc * yc + y) * xc + x
-                            Dim desc_ind As Integer = (newzc * yc + newyc) * xc + newxc
-                            desc(desc_ind) = asc(asc_ind)
-                            newxc += 1
-                        Next
-                        newyc += 1
-                    Next
-                    newzc += 1
+        ' The turned box swaps its x and y sizes at 90 and 270 degrees.
+        newxc = xc
+        newyc = yc
+        If wat = 90 Or wat = 270 Then newxc = yc : newyc = xc
+        For z As Integer = 0 To zc - 1
+            For y As Integer = 0 To yc - 1
+                For x As Integer = 0 To xc - 1
+                    bltype = asc((z * yc + y) * xc + x)
+                    Select Case wat
+                        Case 90
+                            desc((z * newyc + x) * newxc + yc - 1 - y) = bltype
+                        Case 180
+                            desc((z * newyc + yc - 1 - y) * newxc + xc - 1 - x) = bltype
+                        Case 270
+                            desc((z * newyc + xc - 1 - x) * newxc + y) = bltype
+                        Case 360
+                            desc((z * newyc + y) * newxc + x) = bltype
+                    End Select
                 Next
-            Case 270
-
-            Case 360
-
-
-        End Select
-        For x As Integer = lx To hx
-            For y As Integer = ly To hy
-                For z As Integer = lz To hz
-                    xloop = Math.Abs(xadd - x)
-                    yloop = Math.Abs(yadd - y)
-                    zloop = Math.Abs(zadd - z)
-                    index = (zloop * yc + yloop) * xc + xloop
+            Next
+        Next
+        For x As Integer = 0 To newxc - 1
+            For y As Integer = 0 To newyc - 1
+                For z As Integer = 0 To zc - 1
+                    index = (z * newyc + y) * newxc + x
                     If Not desc(index) = 0 Then
-                        blox.Add(xloop & "," & yloop & "," & zloop & "," & desc(index) & ":")
+                        blox.Add(x & "," & y & "," & z & "," & desc(index) & ":")
                     End If
                 Next
             Next
@@ -220,7 +208,7 @@ Partial Public Class Main
         writename = "Rotation"
         write_blox()
     End Sub
-    Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
         Dim sInfo As New ProcessStartInfo(e.Link.LinkData.ToString)
         Process.Start(sInfo)
     End Sub

@@ -7,10 +7,10 @@ Partial Public Class Main
     Friend WithEvents DomainUpDown2 As System.Windows.Forms.DomainUpDown
     Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
 
-    Public vbscript As MSScriptControl.ScriptControl
-    Public admins As List(Of String)
-    Public jails As List(Of String)
-    Public modules As List(Of String)
+    Public vbscript As New MSScriptControl.ScriptControl
+    Public admins As New List(Of String)
+    Public jails As New List(Of String)
+    Public modules As New List(Of String)
 
     Public bufferlength As Integer
 
@@ -19,13 +19,13 @@ Partial Public Class Main
     Public channel As String
     Public mpass As String
     Private buffer() As Byte
-    Public version As String
+    Public version As String = My.Application.Info.Version.ToString()
     Public keepalive As Boolean
 
     Public Shared bname As String
 
 
-    Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         LinkLabel1.Links.Remove(LinkLabel1.Links.Item(0))
         LinkLabel1.Links.Add(0, LinkLabel1.Text.Length, "http://bot-author.example")
         ' GLOBALS
@@ -239,7 +239,7 @@ endd:
         ' Id 5 and any id above 15 give Nothing.
         Return Nothing
     End Function
-    Private Sub Socket_Connected(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockConnectedEventArgs)
+    Private Sub Socket_Connected(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockConnectedEventArgs) Handles Socket.Connected
         ' The handshake is 131 bytes: id 0 at byte 0, protocol byte 7 at byte 1, the name in bytes
         ' 2-65, mpass in bytes 66-129 and byte 130. Without mpass nothing is sent.
         Dim PacketId(130) As Byte
@@ -273,7 +273,7 @@ endd:
         Socket.Send(PacketId)
     End Sub
 
-    Private Sub Socket_DataArrival(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockDataArrivalEventArgs)
+    Private Sub Socket_DataArrival(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockDataArrivalEventArgs) Handles Socket.DataArrival
         Dim Bytesincoming As Integer = e.TotalBytes
         Dim data(e.TotalBytes - 1) As Byte
         Dim backup As Integer
@@ -325,7 +325,7 @@ endd:
         End If
     End Sub
 
-    Private Sub Socket_Disconnected(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Socket_Disconnected(ByVal sender As Object, ByVal e As System.EventArgs) Handles Socket.Disconnected
         Socket.Close()
         updatebox(" -- Lost Connection -- ", Color.DarkRed, False)
         keeper.Enabled = False

@@ -349,10 +349,8 @@ Public Class Form1
                     If filename = Nothing Then 'hasn't been saved ever so outputs a savedialog
                         SaveFileDialog1.ShowDialog()
                         Dim file As FileInfo = New FileInfo(SaveFileDialog1.FileName)
-                        ' Only the name, without folder or extension, is kept, so the files are
-                        ' written relative to the process's current directory. The Save menu paths
-                        ' keep the full folder.
-                        filename = file.Name.Replace(file.Extension, "")
+                        ' The full path is kept without its extension, as the Save menu paths do.
+                        filename = file.FullName.Substring(0, file.FullName.LastIndexOf("."))
                         For Each savelayer As Layer In layerlist
                             savelayer._basename = filename
                         Next
@@ -368,6 +366,12 @@ Public Class Form1
 
         End If
         saved = False
+        For Each oldlayer As Layer In layerlist
+            For Each a As Panel In oldlayer._mylist
+                Me.Controls.Remove(a)
+            Next
+        Next
+        layerlist.Clear()
         layers = 1
         currentlayer = 1
         Dim mylayer As New Layer
@@ -673,8 +677,6 @@ Public Class Form1
         ' file is loaded.
         layered = False
         layers = 0
-        layerlist = New List(Of Layer)
-        currentlayer = 0
         renderfile()
         saved = True
     End Sub
@@ -823,6 +825,10 @@ Public Class Form1
                 mousedownm = False
             End If
         End If
+    End Sub
+
+    Private Sub CloseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CloseToolStripMenuItem.Click
+        Me.Close()
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -1,0 +1,116 @@
+''' <summary>
+''' Every test body runs on one STA thread (Mono's X11 forms must stay on a single thread) with
+''' that thread's default Form1 (as Selector sees it); modal dialogs (InputBox, MsgBox, file
+''' dialogs) are answered from Answers by a timer. Disposed default forms come back new.
+''' </summary>
+Module Ui
+    Public Answers As New Queue(Of String)
+    Public Said As New List(Of String)
+    Public Dir As String
+    Private busy As Form
+    Private ReadOnly work As New Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly sta As Threading.Thread = Start()
+
+    Private Function Start() As Threading.Thread
+        Dim t As New Threading.Thread(Sub()
+                                          For Each w In work.GetConsumingEnumerable() : w() : Next
+                                      End Sub) With {.IsBackground = True}
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.Start()
+        Return t
+    End Function
+
+    Sub Run(body As Action(Of Form1))
+        Dim err As Exception = Nothing
+        Dim done As New Threading.ManualResetEventSlim
+        work.Add(
+            Sub()
+                Dim tm As New Timer With {.Interval = 50}
+                Try
+                    Answers.Clear() : Said.Clear() : busy = Nothing
+                    Dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+                    AddHandler tm.Tick, AddressOf Answer
+                    tm.Start()
+                    Dim forms = GetType(Form1).Assembly.GetType("Minebot_Designer.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+                    Dim f As Form1 = forms.GetType().GetProperty("Form1").GetValue(forms)
+                    f.Show()
+                    Application.DoEvents()
+                    body(f)
+                    Assert.Empty(Answers)
+                Catch ex As Exception
+                    err = ex
+                Finally
+                    tm.Dispose()
+                    For Each o In Application.OpenForms.Cast(Of Form).ToArray() : o.Dispose() : Next
+                    done.Set()
+                End Try
+            End Sub)
+        Assert.True(done.Wait(30000), "hung")
+        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
+        Directory.Delete(Dir, True)
+    End Sub
+
+    ''' <summary>Types the next answer into the open dialog and accepts it, or clicks the button of that name.</summary>
+    Private Sub Answer(sender As Object, e As EventArgs)
+        If busy IsNot Nothing AndAlso busy.Visible Then Return
+        busy = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Modal And o.Visible)
+        If busy Is Nothing Then Return
+        If Answers.Count = 0 Then busy.Close() : Return
+        Dim a = Answers.Dequeue()
+        Dim text = busy.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If text IsNot Nothing Then Said.Add(text.GetValue(busy))
+        Dim box = busy.Controls.Cast(Of Control).FirstOrDefault(Function(c) TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown)
+        If box Is Nothing Then
+            busy.Controls.OfType(Of Button).First(Function(b) b.Text = a).PerformClick()
+        Else
+            box.Text = a
+            CType(busy.AcceptButton, Button).PerformClick()
+        End If
+    End Sub
+
+    Sub Say(ParamArray a() As String)
+        For Each s In a : Answers.Enqueue(s) : Next
+    End Sub
+
+    Function Item(f As Form, name As String) As ToolStripMenuItem
+        Dim all = f.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).ToList()
+        For i = 0 To 2 : all.AddRange(all.SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)).ToList()) : Next
+        Return all.First(Function(m) m.Name = (name & "ToolStripMenuItem").Replace("1ToolStripMenuItem", "ToolStripMenuItem1"))
+    End Function
+
+    Sub Menu(f As Form, name As String)
+        Item(f, name).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Picks a block in the Selector window the way a person does: type it, press Choose.</summary>
+    Sub Choose(f As Form, block As String)
+        Menu(f, "ClickToSelectBlock")
+        Dim s = Application.OpenForms("Selector")
+        s.Controls("ComboBox1").Text = block
+        CType(s.Controls("Button1"), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    Function Cells(f As Form) As List(Of Panel)
+        Return f.Controls.OfType(Of Panel).ToList()
+    End Function
+
+    ''' <summary>Raises a control's event (Click, MouseEnter, MouseClick) as the window system would.</summary>
+    Sub Raise(c As Control, ev As String, Optional e As EventArgs = Nothing)
+        GetType(Control).GetMethod("On" & ev, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {If(e, EventArgs.Empty)})
+    End Sub
+
+    Sub Paint(f As Form, block As String, ParamArray at() As Integer)
+        Choose(f, block)
+        For Each i In at : Raise(Cells(f)(i), "Click") : Next
+    End Sub
+
+    Function Lines(name As String) As String()
+        Return File.ReadAllLines(Path.Combine(Dir, name))
+    End Function
+
+    Function InDir(name As String) As String
+        Return Path.Combine(Dir, name)
+    End Function
+End Module
