@@ -555,6 +555,14 @@ Public Class Form1
                     End If
 
                 End If
+                ' Every layer's panels were put on the form as it was read; only the first stays.
+                For Each l As Layer In layerlist
+                    If Not l Is layerlist(0) Then
+                        For Each a As Panel In l._mylist
+                            Me.Controls.Remove(a)
+                        Next
+                    End If
+                Next
                 Me.Enabled = True
                 MsgBox("Loaded!")
                 currentlayer = 1

@@ -4,8 +4,8 @@
 Public Class DesignerTests
     <Fact> Sub NewAsksWidthThenHeightAndAZeroGivesOne()
         Run(Sub(f)
-                Say("3", "0") : Menu(f, "New")
-                Assert.Equal({New Point(10, 28), New Point(29, 28), New Point(48, 28)}, Cells(f).Select(Function(c) c.Location))
+                Say("0", "2") : Menu(f, "New")
+                Assert.Equal({New Point(10, 28), New Point(10, 47)}, Cells(f).Select(Function(c) c.Location))
             End Sub)
     End Sub
 
@@ -119,7 +119,7 @@ Public Class DesignerTests
     <Fact> Sub NewAgainStartsFromOneEmptyLayer()
         Run(Sub(f)
                 Say("3", "2") : Menu(f, "New")
-                Say("No", "2", "1") : Menu(f, "New")
+                Say("No", "2", "0") : Menu(f, "New")
                 Assert.Equal(2, Cells(f).Count)
                 Say(InDir("n.txt"), "OK") : Menu(f, "Save")
                 Assert.Equal({"&1,2:", "  "}, Lines("n.txt"))

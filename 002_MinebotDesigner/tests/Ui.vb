@@ -1,5 +1,5 @@
 ''' <summary>
-''' Every test body runs on one STA thread (Mono's X11 forms must stay on a single thread) with
+''' Every test body runs on one STA thread (Mono's X11 forms are kept to one thread) with
 ''' that thread's default Form1 (as Selector sees it); modal dialogs (InputBox, MsgBox, file
 ''' dialogs) are answered from Answers by a timer. Disposed default forms come back new.
 ''' </summary>
@@ -7,7 +7,7 @@ Module Ui
     Public Answers As New Queue(Of String)
     Public Said As New List(Of String)
     Public Dir As String
-    Private busy As Form
+    Private busy As Form, waited As Integer
     Private ReadOnly work As New Concurrent.BlockingCollection(Of Action)
     Private ReadOnly sta As Threading.Thread = Start()
 
@@ -26,9 +26,13 @@ Module Ui
         work.Add(
             Sub()
                 Dim tm As New Timer With {.Interval = 50}
+                Dim config = GetType(Form).Assembly.GetType("System.Windows.Forms.MWFConfig")
+                Dim was = config.GetMethod("GetValue").Invoke(Nothing, {"FileDialog", "LastFolder"})
                 Try
                     Answers.Clear() : Said.Clear() : busy = Nothing
                     Dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+                    ' Mono's file dialogs hang when the folder they remember is gone: point them here.
+                    config.GetMethod("SetValue").Invoke(Nothing, {"FileDialog", "LastFolder", Dir})
                     AddHandler tm.Tick, AddressOf Answer
                     tm.Start()
                     Dim forms = GetType(Form1).Assembly.GetType("Minebot_Designer.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
@@ -41,20 +45,22 @@ Module Ui
                     err = ex
                 Finally
                     tm.Dispose()
+                    config.GetMethod("SetValue").Invoke(Nothing, {"FileDialog", "LastFolder", If(was, Path.GetTempPath())})
                     For Each o In Application.OpenForms.Cast(Of Form).ToArray() : o.Dispose() : Next
                     done.Set()
                 End Try
             End Sub)
         Assert.True(done.Wait(30000), "hung")
-        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
         Directory.Delete(Dir, True)
+        If err IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
-    ''' <summary>Types the next answer into the open dialog and accepts it, or clicks the button of that name.</summary>
+    ''' <summary>Once a new dialog has shown a tick, types the next answer into it and accepts it, or clicks the button of that name.</summary>
     Private Sub Answer(sender As Object, e As EventArgs)
-        If busy IsNot Nothing AndAlso busy.Visible Then Return
-        busy = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(o) o.Modal And o.Visible)
-        If busy Is Nothing Then Return
+        Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(o) o.Modal And o.Visible)
+        If d Is Nothing Or d IsNot busy Then busy = d : waited = 0 : Return
+        waited += 1
+        If waited <> 1 Then Return
         If Answers.Count = 0 Then busy.Close() : Return
         Dim a = Answers.Dequeue()
         Dim text = busy.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -107,7 +113,7 @@ Module Ui
     End Sub
 
     Function Lines(name As String) As String()
-        Return File.ReadAllLines(Path.Combine(Dir, name))
+        Return File.ReadAllLines(InDir(name))
     End Function
 
     Function InDir(name As String) As String
