@@ -16,6 +16,7 @@ Module Bot
         Dim t As New Threading.Thread(
             Sub()
                 Dim old = Environment.CurrentDirectory
+                OwnContext()
                 Try
                     Try : DeleteSetting("SH") : Catch : End Try
                     Errors.Clear()
@@ -94,6 +95,30 @@ Module Bot
         File.WriteAllText(p, text)
         Return p
     End Function
+
+    ''' <summary>
+    ''' Mono's WindowsFormsSynchronizationContext posts to a control of the first thread that made
+    ''' one, dead after the first test; this gives each test thread a context posting to itself.
+    ''' </summary>
+    Sub OwnContext()
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(New ThreadContext())
+    End Sub
+
+    Private Class ThreadContext
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly c As New Control()
+        Sub New()
+            c.CreateControl()
+            Dim h = c.Handle
+        End Sub
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            c.BeginInvoke(d, state)
+        End Sub
+        Public Overrides Function CreateCopy() As Threading.SynchronizationContext
+            Return Me
+        End Function
+    End Class
 End Module
 
 ''' <summary>A second player on the server: a raw Classic client that keeps every packet it gets.</summary>
