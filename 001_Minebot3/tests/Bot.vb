@@ -88,7 +88,7 @@ Module Bot
         Return f.RichTextBox1.Text
     End Function
 
-    ''' <summary>Writes a file under the test folder (or the bot's own folder when inBot).</summary>
+    ''' <summary>Writes a file under the test folder.</summary>
     Function Put(name As String, text As String) As String
         Dim p = Path.Combine(Dir, name)
         Directory.CreateDirectory(Path.GetDirectoryName(p))
