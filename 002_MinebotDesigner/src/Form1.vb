@@ -33,14 +33,14 @@ Public Class Form1
     Public Sub updatematerial()
         Dim mylayer As Layer = layerlist.Item(currentlayer - 1)
         If mylayer._colors = 9 Then
-            If mylayer._blocks.Contains(currentmaterial) Then
+            If mylayer._blocks.Contains(currentmaterial, StringComparer.OrdinalIgnoreCase) Then
                 ClickToSelectBlockToolStripMenuItem.Text = currentmaterial
             Else
                 loadstuff()
                 If mylayer._colors = 9 Then
                     mylayer._colors = 9
                     For Each mybutton As Panel In mylayer._mylist
-                        If LCase(blockb(mybutton.BackColor)) = mylayer._blocks(mylayer._colors) Then
+                        If LCase(blockb(mybutton.BackColor)) = LCase(mylayer._blocks(mylayer._colors)) Then
                             mybutton.BackColor = Color.Transparent
                         End If
                     Next
@@ -51,7 +51,7 @@ Public Class Form1
         Else
             ' While slots remain, Air takes none. It is painted transparent and saved as a space.
             If Not currentmaterial = "Air" Then
-                If mylayer._blocks.Contains(currentmaterial) Then
+                If mylayer._blocks.Contains(currentmaterial, StringComparer.OrdinalIgnoreCase) Then
                     ClickToSelectBlockToolStripMenuItem.Text = currentmaterial
                 Else
                     mylayer._colors += 1
@@ -73,14 +73,13 @@ Public Class Form1
                 Dim blockcolor As String = blockb(litem.BackColor)
                 Dim tmm As Boolean = False
                 For loke As Integer = 1 To 9
-                    If LCase(loke) = LCase(blockcolor) Then tmm = True
-                    If Not tmm And colorcount <> 9 Then
-                        tmp(colorcount) = blockcolor
-                        colorcount += 1
-                    ElseIf colorcount = 9 Then
-                        litem.BackColor = Color.Transparent
-                    End If
+                    If LCase(tmp(loke)) = LCase(blockcolor) Then tmm = True
                 Next
+                If Not tmm And colorcount <> 9 Then
+                    tmp(colorcount) = blockcolor
+                    colorcount += 1
+                End If
+                counter += 1
             Next
         Next
         If colorcount <= 9 Then mylayer._colors = colorcount
@@ -356,6 +355,9 @@ Public Class Form1
                         Next
                         rendertofile()
                     Else ' hass been saved once before so does not output dialog
+                        For Each savelayer As Layer In layerlist
+                            savelayer._basename = filename
+                        Next
                         rendertofile()
                     End If
                 Case MsgBoxResult.No
@@ -366,6 +368,7 @@ Public Class Form1
 
         End If
         saved = False
+        filename = Nothing
         For Each oldlayer As Layer In layerlist
             For Each a As Panel In oldlayer._mylist
                 Me.Controls.Remove(a)
@@ -410,7 +413,7 @@ Public Class Form1
     End Sub
     Private Sub generate_blocklist(ByVal mylayer As Layer)
         mylayer._colors = 0
-        Array.Clear(mylayer._blocks, 0, 9)
+        Array.Clear(mylayer._blocks, 0, mylayer._blocks.Length)
 
         ' Slots fill in order of first appearance, row by row, so the digit a block gets depends
         ' on where it first occurs in the grid.
@@ -601,7 +604,7 @@ Public Class Form1
 
             Else
                 myfirstlayer._blocks = blocks
-                myfirstlayer._colors = colorcount
+                myfirstlayer._colors = colorcount - 1
 
 
                 ' This reads exactly bwidth characters from each row line. The cell index keeps
@@ -684,7 +687,8 @@ Public Class Form1
         ' layered must be False before renderfile, or the "%" line is skipped and only the first
         ' file is loaded.
         layered = False
-        layers = 0
+        ' A file without a "%" line holds one layer.
+        layers = 1
         renderfile()
         saved = True
     End Sub

@@ -103,16 +103,39 @@ Public Class DesignerTests
             End Sub)
     End Sub
 
-    ' Nine blocks fill the palette; at saving a tenth block in row order becomes air, a space.
-    <Fact> Sub PaletteOfNineClearsATenthBlockToAir()
+    ' Nine blocks fill a layer's palette: a tenth, also after Open, clears the ninth slot's cells
+    ' to air and takes its slot; a listed block clears nothing; saving lists only what is left.
+    <Fact> Sub ATenthBlockTakesTheNinthSlot()
         Run(Sub(f)
                 Dim names = {"Stone", "Grass", "Dirt", "Cobble stone", "Wood", "Plant", "Still Water", "Gravel", "Gold ore"}
                 Say("10", "1") : Menu(f, "New")
                 For i = 0 To 8 : Paint(f, names(i), i + 1) : Next
                 Paint(f, "Iron ore", 0)
+                Assert.Equal("Iron ore", Item(f, "ClickToSelectBlock").Text)
+                Assert.Equal(Color.Transparent, Cells(f)(9).BackColor)
                 Say(InDir("ten.txt"), "OK") : Menu(f, "Save")
                 Assert.Equal({"&1,10:", "#iron ore", "#stone", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#gravel", "123456789 "}, Lines("ten.txt"))
-                Assert.Equal(Color.Transparent, Cells(f)(9).BackColor)
+                Say(InDir("ten.txt"), "OK") : Menu(f, "Open")
+                Paint(f, "Iron", 9)
+                Paint(f, "Grass", 1)
+                Say("OK") : Menu(f, "Save")
+                Assert.Equal({"&1,10:", "#iron ore", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#iron", "12234567 8"}, Lines("ten.txt"))
+            End Sub)
+    End Sub
+
+    ' A file without "%" is one layer; New → Yes saves it back there, and the new design is unnamed.
+    <Fact> Sub AnOpenedOneLayerFileSavesBackToItself()
+        Run(Sub(f)
+                File.WriteAllLines(InDir("one.txt"), {"&1,2:", "#stone", "1 "})
+                Say(InDir("one.txt"), "OK") : Menu(f, "Open")
+                Paint(f, "Dirt", 1)
+                Say("OK") : Menu(f, "Layers1")
+                Say("Yes", "OK", "1", "1") : Menu(f, "New")
+                Assert.Equal({"&1,2:", "#stone", "#dirt", "12"}, Lines("one.txt"))
+                Paint(f, "Stone", 0)
+                Say(InDir("new.txt"), "OK") : Menu(f, "Save")
+                Assert.Equal({"&1,1:", "#stone", "1"}, Lines("new.txt"))
+                Assert.Equal("You have 1 layers.", Said(1))
             End Sub)
     End Sub
 
