@@ -158,14 +158,14 @@ Partial Public Class Main
     ''' </summary>
     Public Sub SendMessage(ByVal text As String)
         If silence Then Exit Sub
-        Do
+        Do While text <> ""
             Dim p(65) As Byte
             p(0) = 13
             p(1) = 255
             Array.Copy(getbytes(Mid(text, 1, 64).PadRight(64)), 0, p, 2, 64)
             Socket.Send(p)
             text = Mid(text, 65)
-        Loop While text.Length > 0
+        Loop
     End Sub
 
     Private Sub sendpos()

@@ -4,17 +4,18 @@ Public Class Settings
         TextBox1.Text = GetSetting("SH", "Minebot", "Admins", "")
         TextBox2.Text = GetSetting("SH", "Minebot", "Prefix", "!")
         TextBox3.Text = GetSetting("SH", "Minebot", "Jail", "")
+        If TextBox3.Text = "n,n,n" Then TextBox3.Text = ""
         TextBox6.Text = Main.bname
     End Sub
 
     ''' <summary>
-    ''' Stores the lists as Main_Load reads them (admins "a;b;", jails "x,y|z:") and hands them to
-    ''' the running bot.
+    ''' Stores the lists as Main_Load reads them (admins "a;b;", jails "x,y|z:", no jails "n,n,n")
+    ''' and hands them to the running bot.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         SaveSetting("SH", "Minebot", "Admins", TextBox1.Text)
         SaveSetting("SH", "Minebot", "Prefix", TextBox2.Text)
-        SaveSetting("SH", "Minebot", "Jail", TextBox3.Text)
+        SaveSetting("SH", "Minebot", "Jail", If(TextBox3.Text = "", "n,n,n", TextBox3.Text))
         Main.admins.Clear()
         Main.admins.AddRange(TextBox1.Text.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
         Main.jails.Clear()
