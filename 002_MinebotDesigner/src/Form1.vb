@@ -350,16 +350,11 @@ Public Class Form1
                         Dim file As FileInfo = New FileInfo(SaveFileDialog1.FileName)
                         ' The full path is kept without its extension, as the Save menu paths do.
                         filename = file.FullName.Substring(0, file.FullName.LastIndexOf("."))
-                        For Each savelayer As Layer In layerlist
-                            savelayer._basename = filename
-                        Next
-                        rendertofile()
-                    Else ' hass been saved once before so does not output dialog
-                        For Each savelayer As Layer In layerlist
-                            savelayer._basename = filename
-                        Next
-                        rendertofile()
                     End If
+                    For Each savelayer As Layer In layerlist
+                        savelayer._basename = filename
+                    Next
+                    rendertofile()
                 Case MsgBoxResult.No
 
                 Case MsgBoxResult.Cancel
