@@ -592,12 +592,13 @@ theend:
             End Try
             If text.StartsWith("#") Then
 
-            ElseIf text.Substring(0, 7) = "script@" Then
+            ElseIf text.StartsWith("script@") Then
                 Dim moss As String = text.Substring(7, text.Length - 7)
                 Dim dapath As IO.FileInfo = New IO.FileInfo(moss)
                 settings = settings.Replace(dapath.FullName + ";", "")
                 name = name + dapath.FullName + ";"
             Else
+                file.Close()
                 loadmodules(True)
 
                 Exit Sub

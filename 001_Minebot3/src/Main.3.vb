@@ -373,7 +373,7 @@ Partial Public Class Main
             If Not IsNumeric(ch) Then
                 If Not isalpha(ch) Then
 
-                    If ch <> "!" Or ch <> "@" Or ch <> "#" Or ch <> "$" Or ch <> "%" Or ch <> "*" Or ch <> "(" Or ch <> ")" Or ch <> "=" Or ch <> "-" Or ch <> "_" Or ch <> "+" Or ch <> "/" Or ch <> "\" Or ch <> "<" Or ch <> ">" Or ch <> "?" Or ch <> "." Or ch <> "," Or ch <> " " Then
+                    If ch <> "!" And ch <> "@" And ch <> "#" And ch <> "$" And ch <> "%" And ch <> "*" And ch <> "(" And ch <> ")" And ch <> "=" And ch <> "-" And ch <> "_" And ch <> "+" And ch <> "/" And ch <> "\" And ch <> "<" And ch <> ">" And ch <> "?" And ch <> "." And ch <> "," And ch <> " " Then
                     Else
                         newstring += ch
                     End If
@@ -397,7 +397,7 @@ Partial Public Class Main
             If Not IsNumeric(ch) Then
                 If Not isalpha(ch) Then
 
-                    If ch <> "!" Or ch <> "@" Or ch <> "#" Or ch <> "$" Or ch <> "%" Or ch <> "*" Or ch <> "(" Or ch <> ")" Or ch <> "=" Or ch <> "-" Or ch <> "_" Or ch <> "+" Or ch <> "/" Or ch <> "\" Or ch <> "<" Or ch <> ">" Or ch <> "?" Or ch <> "." Or ch <> "," Or ch <> " " Then
+                    If ch = "!" Or ch = "@" Or ch = "#" Or ch = "$" Or ch = "%" Or ch = "*" Or ch = "(" Or ch = ")" Or ch = "=" Or ch = "-" Or ch = "_" Or ch = "+" Or ch = "/" Or ch = "\" Or ch = "<" Or ch = ">" Or ch = "?" Or ch = "." Or ch = "," Or ch = " " Then
                         newstring += ch
                     End If
 

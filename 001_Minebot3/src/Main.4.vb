@@ -47,11 +47,11 @@ Partial Public Class Main
         Dim message As String = ""
         Dim final As String = ""
         If data.Contains(" ") Then
-            If data.Substring(0, 4) = "PING" Then
+            If data.StartsWith("PING") Then
                 Dim msg = data.Substring(data.IndexOf(":") + 1, data.Length - (data.IndexOf(":") + 1))
                 send("PONG :" & msg)
             Else 'different type of message recieved
-                If data.Substring(data.IndexOf(" ") + 1, 7) = "PRIVMSG" Then
+                If data.Substring(data.IndexOf(" ") + 1).StartsWith("PRIVMSG") Then
                     Dim data_split As String() = Nothing
                     data = data.Remove(0, 1)
                     data_split = data.Split("!"c)
@@ -63,7 +63,7 @@ Partial Public Class Main
                 final = final.Replace(vbCr, "")
                 final = final.Replace(vbLf, "")
                 final = stripillegal2(final)
-                If irc = 1 Or irc = 3 Then
+                If final <> "" And (irc = 1 Or irc = 3) Then
                     If message.StartsWith("#") Then
                         SendMessage("#&4IRC:&e" & final)
                     Else

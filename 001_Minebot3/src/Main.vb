@@ -57,7 +57,7 @@ Partial Public Class Main
                     ' throws, which logs the error and stops the loop.
                     adminsss = adminss.Substring(0, (InStr(adminss, ";") - 1))
                     admins.Add(adminsss)
-                    adminss = adminss.Replace(adminsss & ";", "")
+                    adminss = adminss.Substring(adminsss.Length + 1)
                     If adminss.Contains(";") = False Then Exit While
                 Catch ex As Exception
                     updatebox("=-=-Error Loading admins-=-=", Color.Red, False)
@@ -79,7 +79,7 @@ nextt:
             Dim tempj As String
             tempj = jx.Substring(0, (InStr(jx, ":") - 1))
             jails.Add(tempj)
-            jx = jx.Replace(tempj & ":", "")
+            jx = jx.Substring(tempj.Length + 1)
             If jx.Contains(":") Then GoTo nextt
         End If
 

@@ -187,6 +187,12 @@ Public Class CommandTests
             End Sub)
     End Sub
 
+    ' A line that is neither "#..." nor "script@..." stops reading minebot.ini; no module loads.
+    <Fact>
+    Sub AnIniLineOfNeitherKindStopsTheModules()
+        Run(Sub(f) Assert.Empty(f.modules), Sub() Put("minebot.ini", "ab" & vbCrLf & "script@one.vbs"))
+    End Sub
+
     <Fact>
     Sub IrcRelaysBothWaysAndAnswers()
         Dim ircd As Process = Nothing, ircPort = FreePort()
@@ -198,13 +204,15 @@ Public Class CommandTests
                     Dim bob = Join(f, "Bob")
                     Type(f, "!irc 3") : t.Wait("^:Minebot!.* JOIN ", True)
                     bob.Say("hello irc") : t.Heard("Bob: hello irc")
-                    t.Say("hi game") : Sees(bob, "&4IRC:&e<tester> hi game")
+                    ' Only letters, digits and the listed signs come through; lines other than PRIVMSG relay nothing.
+                    t.Say("hi 'game'") : Sees(bob, "&4IRC:&e<tester> hi game")
                     t.Say("+time") : t.Heard("\d{1,2}:\d\d:\d\d", True)
                     t.Say("+say echoed") : t.Heard("echoed")
                     t.Say("+ssay shouted") : Sees(bob, "shouted")
                     t.Say("+eval SendMessage ""evaled""") : Sees(bob, "evaled")
                     t.Say("+eval2 sname") : t.Heard("Return: Test D3")
                     t.Say("+help") : t.Heard("Commands are +time, +say, +ssay, +eval, +eval2, and +help.")
+                    Assert.Equal(0, Said(bob, "&4IRC:&e"))
                     Type(f, "!irc 0") : t.Wait(" QUIT ")
                     t.Close()
                 End Sub, Sub()

@@ -118,8 +118,8 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' This maps a block name to its cell color, ignoring case. Unknown names return the Integer 1
-    ''' rather than a Color.
+    ''' This maps a block name to its cell color, ignoring case. Unknown names, and no name, give
+    ''' the default back color of a cell never painted.
     ''' </summary>
     Function blocka(ByVal text As String)
         text = LCase(text)
@@ -143,7 +143,7 @@ Public Class Form1
             Case "still lava"
                 Return Color.OrangeRed
             Case "sand"
-                Return Color.SandyBrown
+                Return Color.Khaki
             Case "gravel"
                 Return Color.IndianRed
             Case "gold ore"
@@ -209,7 +209,7 @@ Public Class Form1
             Case "stair"
                 Return Color.GhostWhite
             Case "brick"
-                Return Color.OrangeRed
+                Return Color.Firebrick
             Case "tnt"
                 Return Color.DarkRed
             Case "books"
@@ -219,14 +219,12 @@ Public Class Form1
             Case "obsidian"
                 Return Color.Black
             Case Else
-                Return 1
+                Return DefaultBackColor
         End Select
     End Function
 
     ''' <summary>
-    ''' This is the reverse of blocka. Select Case takes the first matching Case, so a color listed
-    ''' under two names always reads back as the earlier name. The unknown result 1 is what
-    ''' generate_blocklist tests as "1".
+    ''' This is the reverse of blocka. The unknown result 1 is what generate_blocklist tests as "1".
     ''' </summary>
     Function blockb(ByVal text As Color)
         Select Case text
@@ -248,7 +246,7 @@ Public Class Form1
                 Return "still water"
             Case Color.OrangeRed
                 Return "still lava"
-            Case Color.SandyBrown
+            Case Color.Khaki
                 Return "sand"
             Case Color.IndianRed
                 Return "gravel"
@@ -314,7 +312,7 @@ Public Class Form1
                 Return "double stair"
             Case Color.GhostWhite
                 Return "stair"
-            Case Color.OrangeRed
+            Case Color.Firebrick
                 Return "brick"
             Case Color.DarkRed
                 Return "tnt"
@@ -346,7 +344,7 @@ Public Class Form1
             Select Case k
                 Case MsgBoxResult.Yes
                     If filename = Nothing Then 'hasn't been saved ever so outputs a savedialog
-                        SaveFileDialog1.ShowDialog()
+                        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
                         Dim file As FileInfo = New FileInfo(SaveFileDialog1.FileName)
                         ' The full path is kept without its extension, as the Save menu paths do.
                         filename = file.FullName.Substring(0, file.FullName.LastIndexOf("."))
@@ -526,118 +524,125 @@ Public Class Form1
 
         layerlist.Add(myfirstlayer)
         currentlayer = 1
-        ' The form stays disabled from here until the last file has been read.
+        ' The form stays disabled until the last file is read. A file that fails to load is shown.
         Me.Enabled = False
-        Do
-            If myreader.EndOfStream = False Then
-                myline = myreader.ReadLine()
-            Else
-                myreader.Close()
-                If layered Then
-                    If Not layercounter = layers Then
-                        layercounter += 1
-                        myreader = New System.IO.StreamReader(filename & "_" & layercounter & ".txt")
-
-                        myfirstlayer = New Layer
-                        myfirstlayer._layernumber = layercounter
-                        colorcount = 1
-                        counter = 0
-                        For n = 1 To 9
-                            blocks(n) = Nothing
-                        Next
-                        myline = ""
-                        layerlist.Add(myfirstlayer)
-                        currentlayer += 1
-                        Continue Do
-
-                    End If
-
-                End If
-                ' Every layer's panels were put on the form as it was read; only the first stays.
-                For Each l As Layer In layerlist
-                    If Not l Is layerlist(0) Then
-                        For Each a As Panel In l._mylist
-                            Me.Controls.Remove(a)
-                        Next
-                    End If
-                Next
-                Me.Enabled = True
-                MsgBox("Loaded!")
-                currentlayer = 1
-                Exit Do
-
-
-            End If
-            If myline.StartsWith("&") Then
-                ' For "&12,8:" IndexOf(",") is 3, so Substring(1, 2) gives "12". This assumes "&"
-                ' is the first character.
-                bheight = CInt((myline.Substring(myline.IndexOf("&") + 1, myline.IndexOf(",") - 1)))
-                ' InStr is 1-based, so it equals the 0-based index just past the comma. For
-                ' "&12,8:" this is Substring(4, 6 - 4 - 1) = "8".
-                bwidth = CInt(myline.Substring(InStr(myline, ","), InStr(myline, ":") - InStr(myline, ",") - 1))
-                myfirstlayer._bheight = bheight
-                myfirstlayer._bwidth = bwidth
-                Generate_Form(myfirstlayer._bwidth, myfirstlayer._bheight)
-            ElseIf myline.StartsWith("#") Then
-                ' Palette lines fill slots from 1 in file order, matching the digits in the rows.
-                blocks(colorcount) = myline.Substring(1, myline.Length - 1)
-                colorcount += 1
-            ElseIf myline.StartsWith("%") Then
-                If Not layered Then
-                    layered = True
-                    currentlayer = 1
-                    ' The stored number counts extra files, so one is added. The check on layered
-                    ' means only the first "%" seen is used, which is why
-                    ' OpenToolStripMenuItem_Click sets layered to False first.
-                    layers = CInt(myline.Substring(1, (myline.Length - 1)) + 1)
+        Try
+            Do
+                If myreader.EndOfStream = False Then
+                    myline = myreader.ReadLine()
                 Else
+                    myreader.Close()
+                    If layered Then
+                        If Not layercounter = layers Then
+                            layercounter += 1
+                            myreader = New System.IO.StreamReader(filename & "_" & layercounter & ".txt")
+
+                            myfirstlayer = New Layer
+                            myfirstlayer._layernumber = layercounter
+                            colorcount = 1
+                            counter = 0
+                            For n = 1 To 9
+                                blocks(n) = Nothing
+                            Next
+                            myline = ""
+                            layerlist.Add(myfirstlayer)
+                            currentlayer += 1
+                            Continue Do
+
+                        End If
+
+                    End If
+                    ' Every layer's panels were put on the form as it was read; only the first stays.
+                    For Each l As Layer In layerlist
+                        If Not l Is layerlist(0) Then
+                            For Each a As Panel In l._mylist
+                                Me.Controls.Remove(a)
+                            Next
+                        End If
+                    Next
+                    Me.Enabled = True
+                    MsgBox("Loaded!")
+                    currentlayer = 1
+                    Exit Do
+
+
+                End If
+                If myline.StartsWith("&") Then
+                    ' For "&12,8:" IndexOf(",") is 3, so Substring(1, 2) gives "12". This assumes "&"
+                    ' is the first character.
+                    bheight = CInt((myline.Substring(myline.IndexOf("&") + 1, myline.IndexOf(",") - 1)))
+                    ' InStr is 1-based, so it equals the 0-based index just past the comma. For
+                    ' "&12,8:" this is Substring(4, 6 - 4 - 1) = "8".
+                    bwidth = CInt(myline.Substring(InStr(myline, ","), InStr(myline, ":") - InStr(myline, ",") - 1))
+                    myfirstlayer._bheight = bheight
+                    myfirstlayer._bwidth = bwidth
+                    Generate_Form(myfirstlayer._bwidth, myfirstlayer._bheight)
+                ElseIf myline.StartsWith("#") Then
+                    ' Palette lines fill slots from 1 in file order, matching the digits in the rows.
+                    blocks(colorcount) = myline.Substring(1, myline.Length - 1)
+                    colorcount += 1
+                ElseIf myline.StartsWith("%") Then
+                    If Not layered Then
+                        layered = True
+                        currentlayer = 1
+                        ' The stored number counts extra files, so one is added. The check on layered
+                        ' means only the first "%" seen is used, which is why
+                        ' OpenToolStripMenuItem_Click sets layered to False first.
+                        layers = CInt(myline.Substring(1, (myline.Length - 1)) + 1)
+                    Else
+                        Continue Do
+                    End If
+
+                ElseIf myline.StartsWith("-") Then
                     Continue Do
+
+                Else
+                    myfirstlayer._blocks = blocks.Clone()
+                    myfirstlayer._colors = colorcount - 1
+
+
+                    ' This reads exactly bwidth characters from each row line. The cell index keeps
+                    ' running across rows, matching the row-major order Generate_Form built.
+                    For b As Integer = 0 To myfirstlayer._bwidth - 1
+                        Dim c As String = myline.Substring(b, 1)
+                        ' After this a space is an empty string, which the guard below skips, so a
+                        ' blank cell keeps its default back color.
+                        c = c.Replace(" ", "")
+                        Select Case c
+
+                            Case " "
+
+                                myfirstlayer._mylist(counter).BackColor = Color.Transparent
+                            Case "S"
+                                myfirstlayer._mylist(counter).BackColor = Color.Transparent
+                            Case "X"
+                                myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(1))
+
+
+                            Case Else
+                                ' The digit character is used as a slot index, so "3" paints with the
+                                ' third "#" block.
+                                If Not c = Nothing Then myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(CStr(c)))
+
+                        End Select
+
+                        counter += 1
+                    Next
                 End If
 
-            ElseIf myline.StartsWith("-") Then
-                Continue Do
 
-            Else
-                myfirstlayer._blocks = blocks
-                myfirstlayer._colors = colorcount - 1
-
-
-                ' This reads exactly bwidth characters from each row line. The cell index keeps
-                ' running across rows, matching the row-major order Generate_Form built.
-                For b As Integer = 0 To myfirstlayer._bwidth - 1
-                    Dim c As String = myline.Substring(b, 1)
-                    ' After this a space is an empty string, which the guard below skips, so a
-                    ' blank cell keeps its default back color.
-                    c = c.Replace(" ", "")
-                    Select Case c
-
-                        Case " "
-
-                            myfirstlayer._mylist(counter).BackColor = Color.Transparent
-                        Case "S"
-                            myfirstlayer._mylist(counter).BackColor = Color.Transparent
-                        Case "X"
-                            myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(1))
-
-
-                        Case Else
-                            ' The digit character is used as a slot index, so "3" paints with the
-                            ' third "#" block.
-                            If Not c = Nothing Then myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(CStr(c)))
-
-                    End Select
-
-                    counter += 1
-                Next
-            End If
-
-
-        Loop
+            Loop
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        Finally
+            myreader.Close()
+            Me.Enabled = True
+        End Try
 
     End Sub
 
     Private Sub SaveAsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveAsToolStripMenuItem.Click
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         filename = SaveFileDialog1.FileName
         ' This cuts everything from the last dot, since rendertofile appends ".txt" or "_n.txt"
         ' itself; for example, ...\house.txt becomes ...\house.
@@ -652,7 +657,7 @@ Public Class Form1
 
 
         If filename = Nothing Then
-            SaveFileDialog1.ShowDialog()
+            If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
             filename = SaveFileDialog1.FileName
             filename = filename.Substring(0, filename.LastIndexOf("."))
             For Each mylayer As Layer In layerlist
@@ -668,7 +673,7 @@ Public Class Form1
     End Sub
 
     Private Sub OpenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenToolStripMenuItem.Click
-        OpenFileDialog1.ShowDialog()
+        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         filename = OpenFileDialog1.FileName
         filename = filename.Substring(0, filename.LastIndexOf("."))
         bwidth = 0
@@ -690,6 +695,7 @@ Public Class Form1
 
 
     Private Sub AddLayerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddLayerToolStripMenuItem.Click
+        If layers = 0 Then Exit Sub
         layers += 1
         Dim mylayer As New Layer
 
@@ -718,10 +724,12 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' This needs a layer before the current one, since it then shows layer currentlayer - 1.
-    ''' Afterward each layer number is rewritten to its list position plus one.
+    ''' This needs a layer before the current one, since it then shows layer currentlayer - 1; on
+    ''' the first layer, or with no design, it does nothing. Afterward each layer number is
+    ''' rewritten to its list position plus one.
     ''' </summary>
     Private Sub RemoveLayerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveLayerToolStripMenuItem.Click
+        If currentlayer <= 1 Then Exit Sub
         Dim oldlayer1 As Layer = layerlist.Item(currentlayer - 1)
         Dim newlayer1 As Layer = layerlist.Item(currentlayer - 2)
         For Each p As Panel In oldlayer1._mylist
@@ -775,7 +783,7 @@ Public Class Form1
     End Sub
 
     Private Sub PreviousLayerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviousLayerToolStripMenuItem.Click
-        If Not currentlayer = 1 Then
+        If currentlayer > 1 Then
             Dim oldlayer1 As Layer = layerlist.Item(currentlayer - 1)
             currentlayer -= 1
             Dim newlayer1 As Layer = layerlist.Item(currentlayer - 1)
@@ -795,6 +803,7 @@ Public Class Form1
     End Sub
 
     Private Sub FirstLayerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FirstLayerToolStripMenuItem.Click
+        If layers = 0 Then Exit Sub
         Dim oldlayer1 As Layer = layerlist.Item(currentlayer - 1)
         currentlayer = 1
         Dim newlayer1 As Layer = layerlist.Item(0)
@@ -808,6 +817,7 @@ Public Class Form1
     End Sub
 
     Private Sub LastLayerToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LastLayerToolStripMenuItem.Click
+        If layers = 0 Then Exit Sub
         Dim oldlayer1 As Layer = layerlist.Item(currentlayer - 1)
         currentlayer = layers
 

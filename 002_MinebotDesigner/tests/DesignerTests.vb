@@ -6,6 +6,8 @@ Public Class DesignerTests
         Run(Sub(f)
                 Say("0", "2") : Menu(f, "New")
                 Assert.Equal({New Point(10, 28), New Point(10, 47)}, Cells(f).Select(Function(c) c.Location))
+                Raise(Cells(f)(0), "Click") ' no block chosen yet: the cell stays unpainted
+                Assert.Equal(Control.DefaultBackColor, Cells(f)(0).BackColor)
             End Sub)
     End Sub
 
@@ -43,12 +45,13 @@ Public Class DesignerTests
                 Paint(f, "Stone", 0, 5)
                 Paint(f, "Dirt", 1)
                 Say("2", "1") : Menu(f, "AddLayer")
-                Paint(f, "Gold", 1)
+                Paint(f, "Sand", 0)
+                Paint(f, "Brick", 1)
                 Say(InDir("house.txt"), "OK") : Menu(f, "Save")
                 Say(InDir("barn.txt"), "OK") : Menu(f, "SaveAs")
                 For Each n In {"house", "barn"}
                     Assert.Equal({"&2,3:", "#stone", "#dirt", "%1", "12 ", "  1"}, Lines(n & ".txt"))
-                    Assert.Equal({"&1,2:", "#gold", " 1"}, Lines(n & "_2.txt"))
+                    Assert.Equal({"&1,2:", "#sand", "#brick", "12"}, Lines(n & "_2.txt"))
                 Next
                 Assert.Equal({"Saved!", "Saved!"}, Said)
             End Sub)
@@ -67,6 +70,11 @@ Public Class DesignerTests
                 Assert.Equal(Lines("hut.txt"), Lines("copy.txt"))
                 Assert.Equal(Lines("hut_2.txt"), Lines("copy_2.txt"))
                 Assert.Equal({"Loaded!", "Saved!"}, Said)
+                ' A missing layer file is shown, and the form is usable again.
+                File.Delete(InDir("hut_2.txt"))
+                Say(InDir("hut.txt"), "OK") : Menu(f, "Open")
+                Assert.StartsWith("Could not find file", Said(2))
+                Assert.True(f.Enabled)
             End Sub)
     End Sub
 
@@ -78,6 +86,7 @@ Public Class DesignerTests
                 Say("OK") : Menu(f, "Layers1")
                 Menu(f, "RemoveLayer")
                 Assert.Equal(2, Cells(f).Count)
+                Menu(f, "RemoveLayer") ' on the first layer: nothing
                 Say("OK") : Menu(f, "Layers1")
                 Assert.Equal({"You have 2 layers.", "You have 1 layers."}, Said)
             End Sub)
@@ -85,6 +94,7 @@ Public Class DesignerTests
 
     <Fact> Sub FirstNextLastPreviousShowThatLayer()
         Run(Sub(f)
+                For Each m In {"FirstLayer", "LastLayer", "PreviousLayer", "RemoveLayer", "AddLayer"} : Menu(f, m) : Next ' no design: nothing
                 Say("1", "1") : Menu(f, "New")
                 Say("2", "1") : Menu(f, "AddLayer")
                 Say("3", "1") : Menu(f, "AddLayer")
@@ -103,8 +113,9 @@ Public Class DesignerTests
             End Sub)
     End Sub
 
-    ' Nine blocks fill a layer's palette: a tenth, also after Open, clears the ninth slot's cells
-    ' to air and takes its slot; a listed block clears nothing; saving lists only what is left.
+    ' Nine blocks fill a layer's palette: a tenth, also after Open of a layered file, clears the
+    ' ninth slot's cells to air and takes its slot; a listed block clears nothing; saving lists
+    ' only what is left.
     <Fact> Sub ATenthBlockTakesTheNinthSlot()
         Run(Sub(f)
                 Dim names = {"Stone", "Grass", "Dirt", "Cobble stone", "Wood", "Plant", "Still Water", "Gravel", "Gold ore"}
@@ -113,13 +124,14 @@ Public Class DesignerTests
                 Paint(f, "Iron ore", 0)
                 Assert.Equal("Iron ore", Item(f, "ClickToSelectBlock").Text)
                 Assert.Equal(Color.Transparent, Cells(f)(9).BackColor)
+                Say("1", "1") : Menu(f, "AddLayer")
                 Say(InDir("ten.txt"), "OK") : Menu(f, "Save")
-                Assert.Equal({"&1,10:", "#iron ore", "#stone", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#gravel", "123456789 "}, Lines("ten.txt"))
+                Assert.Equal({"&1,10:", "#iron ore", "#stone", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#gravel", "%1", "123456789 "}, Lines("ten.txt"))
                 Say(InDir("ten.txt"), "OK") : Menu(f, "Open")
                 Paint(f, "Iron", 9)
                 Paint(f, "Grass", 1)
                 Say("OK") : Menu(f, "Save")
-                Assert.Equal({"&1,10:", "#iron ore", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#iron", "12234567 8"}, Lines("ten.txt"))
+                Assert.Equal({"&1,10:", "#iron ore", "#grass", "#dirt", "#cobble stone", "#wood", "#plant", "#still water", "#iron", "%1", "12234567 8"}, Lines("ten.txt"))
             End Sub)
     End Sub
 
@@ -144,6 +156,7 @@ Public Class DesignerTests
                 Say("3", "2") : Menu(f, "New")
                 Say("No", "2", "0") : Menu(f, "New")
                 Assert.Equal(2, Cells(f).Count)
+                Menu(f, "Open") : Menu(f, "Save") ' both dialogs cancelled: nothing changes
                 Say(InDir("n.txt"), "OK") : Menu(f, "Save")
                 Assert.Equal({"&1,2:", "  "}, Lines("n.txt"))
             End Sub)

@@ -59,9 +59,9 @@ Module Ui
     Private Sub Answer(sender As Object, e As EventArgs)
         Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(o) o.Modal And o.Visible)
         If d Is Nothing Or d IsNot busy Then busy = d : waited = 0 : Return
+        If Answers.Count = 0 Then busy.Close() : Return ' until it goes: Mono's file dialogs may ignore the first
         waited += 1
         If waited <> 1 Then Return
-        If Answers.Count = 0 Then busy.Close() : Return
         Dim a = Answers.Dequeue()
         Dim text = busy.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         If text IsNot Nothing Then Said.Add(text.GetValue(busy))
