@@ -18,7 +18,7 @@ Partial Public Class Main
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Friend WithEvents Button1 As System.Windows.Forms.Button
 
-    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' The arrow text tracks whether the form is widened, so each click undoes the previous
         ' 200-pixel change.
         If Button1.Text = ">>" Then
@@ -97,7 +97,7 @@ Partial Public Class Main
             Me.log("---- End Chat Log ----")
         End If
     End Sub
-    Private Sub ListBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pList.Click
+    Private Sub pList_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pList.Click
         ' Appends the selected player name to whatever is already typed in the console.
         If (Not (pList.SelectedItem = Nothing)) Then
             Console.Text = (Console.Text + pList.SelectedItem)
@@ -108,7 +108,7 @@ Partial Public Class Main
     ''' added to admins, once only, and the text is framed like a chat line "name: text". Anything
     ''' else is sent as chat.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
+    Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         Dim cmd As String
         cmd = vbscript.Eval("cmd")
         If Console.Text.StartsWith(cmd) = True Then
@@ -389,7 +389,7 @@ Partial Public Class Main
     restart:
         mat = 0
         blocknumber = -1
-        Dim gt As Boolean = False
+        Dim headerread As Boolean = False
         If Not IO.File.Exists(My.Application.Info.DirectoryPath + "\build\" + name + ".txt") Then
             Return False
         End If
@@ -402,7 +402,7 @@ Partial Public Class Main
 
             If text.StartsWith("-") Then
 
-            ElseIf gt = False Then
+            ElseIf headerread = False Then
                 If Not text.StartsWith("&") Then
                     file.Close()
                     Return False
@@ -411,7 +411,7 @@ Partial Public Class Main
                     ' Stored as the last column index, so the column loop runs 0 to sizex
                     ' inclusive.
                     sizex = sizex - 1
-                    gt = True
+                    headerread = True
                 End If
             Else
 
@@ -431,7 +431,7 @@ Partial Public Class Main
                     blocknumber = blocknumber + 1
                     ' Rows past the declared count are ignored rather than placed.
                     If blocknumber > idata Then
-                        GoTo Hell
+                        GoTo nextline
                     End If
                     For xs = 0 To (sizex)
                         Dim stts As String
@@ -440,7 +440,7 @@ Partial Public Class Main
                         Try
                             stts = text.Substring(xs, 1)
                         Catch ex As Exception
-                            GoTo ttt
+                            GoTo nextcolumn
                         End Try
                         Dim bl As String = text.Substring(xs, 1)
 
@@ -474,9 +474,9 @@ Partial Public Class Main
 
 
                         End Select
-ttt:
+nextcolumn:
                     Next
-Hell:
+nextline:
                 End If
             End If
         Loop
@@ -516,7 +516,6 @@ Hell:
             myz = zz
             Refresh()
         End If
-theend:
         Return True
     End Function
     ''' <summary>
@@ -559,7 +558,7 @@ theend:
 
 
         Dim settings As String
-        Dim name As String = ""
+        Dim paths As String = ""
         If Not IO.File.Exists("minebot.ini") Then
             updatebox("Settings file is non-existent", Color.Red, False)
 
@@ -573,8 +572,8 @@ theend:
 
         Do
             If file.EndOfStream = True Then
-                name = settings + name
-                SaveSetting("SH", "Minebot", "mods", name)
+                paths = settings + paths
+                SaveSetting("SH", "Minebot", "mods", paths)
                 loadmodules(False)
                 file.Close()
                 Exit Sub
@@ -584,8 +583,8 @@ theend:
             Catch ex As Exception
                 ' The stored "mods" value loses any path the file lists again. The file's paths
                 ' are then appended, so each path appears once.
-                name = settings + name
-                SaveSetting("SH", "Minebot", "mods", name)
+                paths = settings + paths
+                SaveSetting("SH", "Minebot", "mods", paths)
                 loadmodules(True)
                 file.Close()
                 Exit Sub
@@ -593,10 +592,10 @@ theend:
             If text.StartsWith("#") Then
 
             ElseIf text.StartsWith("script@") Then
-                Dim moss As String = text.Substring(7, text.Length - 7)
-                Dim dapath As IO.FileInfo = New IO.FileInfo(moss)
-                settings = settings.Replace(dapath.FullName + ";", "")
-                name = name + dapath.FullName + ";"
+                Dim scriptpath As String = text.Substring(7, text.Length - 7)
+                Dim script As IO.FileInfo = New IO.FileInfo(scriptpath)
+                settings = settings.Replace(script.FullName + ";", "")
+                paths = paths + script.FullName + ";"
             Else
                 file.Close()
                 loadmodules(True)
@@ -618,19 +617,19 @@ theend:
             Exit Sub
         End If
         For k = 0 To jails.Count - 1
-            Dim yizy As String
-            Dim xxx, yyy, zzz As Short
-            yizy = jails(k)
+            Dim data As String
+            Dim x, y, z As Short
+            data = jails(k)
 
-            xxx = CType(yizy.Substring(0, InStr(yizy, ",") - 1), Short)
-            yizy = yizy.Substring(InStr(yizy, ","), yizy.Length - InStr(yizy, ","))
+            x = CType(data.Substring(0, InStr(data, ",") - 1), Short)
+            data = data.Substring(InStr(data, ","), data.Length - InStr(data, ","))
 
-            yyy = CType(yizy.Substring(0, InStr(yizy, "|") - 1), Short)
-            yizy = yizy.Substring(InStr(yizy, "|"), yizy.Length - InStr(yizy, "|"))
-            zzz = CType(yizy.Substring(0, yizy.Length), Short)
-            yizy = yizy.Substring(InStr(yizy, ":"), yizy.Length - InStr(yizy, ":"))
+            y = CType(data.Substring(0, InStr(data, "|") - 1), Short)
+            data = data.Substring(InStr(data, "|"), data.Length - InStr(data, "|"))
+            z = CType(data.Substring(0, data.Length), Short)
+            data = data.Substring(InStr(data, ":"), data.Length - InStr(data, ":"))
 
-            placeblock(xxx, zzz, yyy, 1, True, True)
+            placeblock(x, z, y, 1, True, True)
 
 
         Next

@@ -113,8 +113,8 @@ Partial Public Class Main
     End Sub
     Public Sub rotate()
         Dim vol As Integer = findvol()
-        Dim asc(vol - 1) As Byte
-        Dim desc(vol - 1) As Byte
+        Dim region(vol - 1) As Byte
+        Dim turned(vol - 1) As Byte
         Dim xc As Integer = 0
         Dim yc As Integer = 0
         Dim zc As Integer = 0
@@ -170,7 +170,7 @@ Partial Public Class Main
                     bltype = getblock_2(x, y, z)
                     If bltype = 12 And sname.Contains("D3") Then bltype = 210
                     index = (zloop * yc + yloop) * xc + xloop
-                    asc(index) = bltype
+                    region(index) = bltype
                 Next
             Next
         Next
@@ -181,16 +181,16 @@ Partial Public Class Main
         For z As Integer = 0 To zc - 1
             For y As Integer = 0 To yc - 1
                 For x As Integer = 0 To xc - 1
-                    bltype = asc((z * yc + y) * xc + x)
+                    bltype = region((z * yc + y) * xc + x)
                     Select Case wat
                         Case 90
-                            desc((z * newyc + x) * newxc + yc - 1 - y) = bltype
+                            turned((z * newyc + x) * newxc + yc - 1 - y) = bltype
                         Case 180
-                            desc((z * newyc + yc - 1 - y) * newxc + xc - 1 - x) = bltype
+                            turned((z * newyc + yc - 1 - y) * newxc + xc - 1 - x) = bltype
                         Case 270
-                            desc((z * newyc + xc - 1 - x) * newxc + y) = bltype
+                            turned((z * newyc + xc - 1 - x) * newxc + y) = bltype
                         Case 360
-                            desc((z * newyc + y) * newxc + x) = bltype
+                            turned((z * newyc + y) * newxc + x) = bltype
                     End Select
                 Next
             Next
@@ -199,8 +199,8 @@ Partial Public Class Main
             For y As Integer = 0 To newyc - 1
                 For z As Integer = 0 To zc - 1
                     index = (z * newyc + y) * newxc + x
-                    If Not desc(index) = 0 Then
-                        blox.Add(x & "," & y & "," & z & "," & desc(index) & ":")
+                    If Not turned(index) = 0 Then
+                        blox.Add(x & "," & y & "," & z & "," & turned(index) & ":")
                     End If
                 Next
             Next

@@ -45,32 +45,32 @@ Partial Public Class Main
         If Not tourney = True Then Exit Sub
         If joining = True Then Exit Sub
         If Not killstring.Contains("Killed by") Then Exit Sub
-        Dim n As String = killstring.Substring(0, InStr(killstring, " ") - 1)
+        Dim victimname As String = killstring.Substring(0, InStr(killstring, " ") - 1)
         killstring = killstring.Substring(InStr(killstring, " "), killstring.Length - InStr(killstring, " "))
         killstring = killstring.Replace("Killed by", "")
         killstring = killstring.Replace(" ", "")
-        Dim x As String = killstring
-        Dim newkiller As player
-        Dim newdeath As player
-        newkiller = getbyname(n)
-        newdeath = getbyname(x)
+        Dim killername As String = killstring
+        Dim victim As player
+        Dim killer As player
+        victim = getbyname(victimname)
+        killer = getbyname(killername)
 
 
         ' Team 0 means the player never joined this round, so kills involving them are not
         ' counted.
-        If newkiller.team = 0 Or newdeath.team = 0 Then Exit Sub
-        newdeath.kills += 1
-        newkiller.deaths += 1
+        If victim.team = 0 Or killer.team = 0 Then Exit Sub
+        killer.kills += 1
+        victim.deaths += 1
         If mode = 1 Then
             ' In team mode the point goes to the team of the player credited with the kill: team 1
             ' is red, anything else is blue.
-            If newdeath.team = 1 Then redteam += 1 Else blueteam += 1
+            If killer.team = 1 Then redteam += 1 Else blueteam += 1
         End If
 
         If mode = 0 Then
             ' The warning fires one kill below each limit: 14 of 15 in free-for-all, 19 of 20 per
             ' team.
-            If newdeath.kills = 14 Then SendMessage("&4LAST KILL WARNING!")
+            If killer.kills = 14 Then SendMessage("&4LAST KILL WARNING!")
 
         End If
 
@@ -79,23 +79,23 @@ Partial Public Class Main
         End If
         ' This must run before lastdeath is overwritten below, or a repeat against the same
         ' opponent could never be detected.
-        If newkiller.lastdeath = newdeath.name Then newdeath.constreak += 1
-        newkiller.streak = 0
-        newdeath.streak += 1
-        newkiller.lastdeath = newdeath.name
-        newdeath.lastkill = newkiller.name
+        If victim.lastdeath = killer.name Then killer.constreak += 1
+        victim.streak = 0
+        killer.streak += 1
+        victim.lastdeath = killer.name
+        killer.lastkill = victim.name
 
-        If mode = 1 And newkiller.team = newdeath.team Then SendMessage("&2" & newdeath.name & ".. &4TEAMKILLER!")
+        If mode = 1 And victim.team = killer.team Then SendMessage("&2" & killer.name & ".. &4TEAMKILLER!")
 
         If mode = 1 Then
-            If newdeath.lastdeath = newkiller.name Then SendMessage("&4REVENGE KILL!") : newdeath.lastdeath = ""
+            If killer.lastdeath = victim.name Then SendMessage("&4REVENGE KILL!") : killer.lastdeath = ""
             ' round_end clears tourney, so any later kill lines are ignored until a new tourney
             ' starts.
             If blueteam = 20 Or redteam = 20 Then SendMessage("&4Kill Limit Reached! &fCease Fire!") : round_end()
         Else
-            If newdeath.lastdeath = newkiller.name Then SendMessage("&4REVENGE KILL!") : newdeath.lastdeath = ""
+            If killer.lastdeath = victim.name Then SendMessage("&4REVENGE KILL!") : killer.lastdeath = ""
 
-            If newdeath.kills = 15 Then SendMessage("&4Kill limit reached! Cease fire!") : round_end()
+            If killer.kills = 15 Then SendMessage("&4Kill limit reached! Cease fire!") : round_end()
 
 
         End If
@@ -238,8 +238,6 @@ Partial Public Class Main
 
     Sub export(ByVal name As String)
 
-        Dim volume As Integer = findvol()
-        Dim volblocks(volume - 1) As Byte
         Dim maxx, maxy, maxz, minx, miny, minz As Integer
         Dim newy As Integer
         Dim newx As Integer
@@ -290,26 +288,21 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Counts the inclusive box size. newx/newy, newz/block and min/max hold the y, z and x bounds
-    ''' here. For example, spans of 4, 2 and 3 give 24.
+    ''' Counts the inclusive box size. For example, spans of 4, 2 and 3 give 24.
     ''' </summary>
     Function findvol()
         Dim count As Integer
 
-        Dim max, min As Integer
-        Dim newy As Integer
-        Dim newx As Integer
-        Dim newz As Integer
-        Dim block As Integer
+        Dim maxx, maxy, maxz, minx, miny, minz As Integer
         count = 0
-        If x1 > x2 Then max = x1 : min = x2 Else max = x2 : min = x1
-        If y1 > y2 Then newy = y1 : newx = y2 Else newy = y2 : newx = y1
-        If z1 > z2 Then block = z1 : newz = z2 Else block = z2 : newz = z1
-        For cubex = min To max
+        If x1 > x2 Then maxx = x1 : minx = x2 Else maxx = x2 : minx = x1
+        If y1 > y2 Then maxy = y1 : miny = y2 Else maxy = y2 : miny = y1
+        If z1 > z2 Then maxz = z1 : minz = z2 Else maxz = z2 : minz = z1
+        For cubex = minx To maxx
 
-            For cubey = newx To newy
+            For cubey = miny To maxy
 
-                For cubez = newz To block
+                For cubez = minz To maxz
                     count += 1
 
                 Next

@@ -47,18 +47,18 @@ Partial Public Class Main
             DomainUpDown1.Items.Add(i)
             DomainUpDown2.Items.Add(i)
         Next
-        Dim adminss As String = GetSetting("SH", "Minebot", "Admins", "NULL")
-        If adminss = "NULL" Then
+        Dim adminlist As String = GetSetting("SH", "Minebot", "Admins", "NULL")
+        If adminlist = "NULL" Then
         Else
-            Dim adminsss As String
+            Dim admin As String
             While True
                 Try
                     ' Each admin must end in ";". With no ";" InStr returns 0 and Substring
                     ' throws, which logs the error and stops the loop.
-                    adminsss = adminss.Substring(0, (InStr(adminss, ";") - 1))
-                    admins.Add(adminsss)
-                    adminss = adminss.Substring(adminsss.Length + 1)
-                    If adminss.Contains(";") = False Then Exit While
+                    admin = adminlist.Substring(0, (InStr(adminlist, ";") - 1))
+                    admins.Add(admin)
+                    adminlist = adminlist.Substring(admin.Length + 1)
+                    If adminlist.Contains(";") = False Then Exit While
                 Catch ex As Exception
                     updatebox("=-=-Error Loading admins-=-=", Color.Red, False)
                     Exit While
@@ -67,23 +67,23 @@ Partial Public Class Main
         End If
         updatebox("=-=-You have " & admins.Count & " admins-=-=", Color.Blue, False)
 
-        Dim testje As String = GetSetting("SH", "Minebot", "Jail", "n,n,n")
+        Dim jailsetting As String = GetSetting("SH", "Minebot", "Jail", "n,n,n")
         ' The default "n,n,n" means no jails are stored. Each jail must end in ":".
-        If testje = "n,n,n" Then
+        If jailsetting = "n,n,n" Then
         Else
             Dim inputt As String = GetSetting("SH", "Minebot", "Jail", "")
-            If inputt = "" Then updatebox("=-=-Failed to load jails-=-=", Color.Red, False) : GoTo endd
+            If inputt = "" Then updatebox("=-=-Failed to load jails-=-=", Color.Red, False) : GoTo loadscripting
             Dim jx As String
             jx = inputt
-nextt:
+nextjail:
             Dim tempj As String
             tempj = jx.Substring(0, (InStr(jx, ":") - 1))
             jails.Add(tempj)
             jx = jx.Substring(tempj.Length + 1)
-            If jx.Contains(":") Then GoTo nextt
+            If jx.Contains(":") Then GoTo nextjail
         End If
 
-endd:
+loadscripting:
         Try
             vbscript.Language = "VBScript"
             vbscript.AddObject("form", Me, True)
@@ -94,13 +94,13 @@ endd:
         End Try
 
         eval("Dim cmd")
-        Dim dd As String = GetSetting("SH", "Minebot", "Prefix", "!")
-        If dd = "" Then
+        Dim prefix As String = GetSetting("SH", "Minebot", "Prefix", "!")
+        If prefix = "" Then
             eval("cmd = " & Chr(34) & "!" & Chr(34))
         Else
             ' Quotes in the prefix are doubled to keep a valid VBScript string literal, e.g. a"b
             ' becomes "a""b". An empty prefix falls back to "!".
-            eval("cmd = " & Chr(34) & dd.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
+            eval("cmd = " & Chr(34) & prefix.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
         End If
 
         loadsettings()
@@ -129,11 +129,11 @@ endd:
         vbscript.AllowUI = True
         vbscript.Timeout = 5000000
         eval("Dim cmd")
-        Dim dd As String = GetSetting("SH", "Minebot", "Prefix", "!")
-        If dd = "" Then
+        Dim prefix As String = GetSetting("SH", "Minebot", "Prefix", "!")
+        If prefix = "" Then
             eval("cmd = " & Chr(34) & "!" & Chr(34))
         Else
-            eval("cmd = " & Chr(34) & dd.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
+            eval("cmd = " & Chr(34) & prefix.Replace(Chr(34), Chr(34) & Chr(34)) & Chr(34))
         End If
 
         Dim plugins As String = GetSetting("SH", "Minebot", "mods", "")
@@ -143,7 +143,7 @@ endd:
             If supress = False Then updatebox("=-=-No modules-=-=", Color.Blue, False)
             Exit Sub
         End If
-        Dim ja As String = ""
+        Dim modulepath As String = ""
         Dim code As String = ""
         While True
             If plugins.Contains(";") = False Then
@@ -153,23 +153,23 @@ endd:
 
             ' The setting is a list where each path ends in ";". Text after the last ";" is never
             ' loaded. Replace removes every copy of the path, so a duplicate loads once.
-            ja = plugins.Substring(0, (InStr(plugins, ";") - 1))
-            plugins = plugins.Replace(ja & ";", "")
+            modulepath = plugins.Substring(0, (InStr(plugins, ";") - 1))
+            plugins = plugins.Replace(modulepath & ";", "")
             Try
                 Dim filereader As System.IO.StreamReader
-                filereader = New System.IO.StreamReader(ja)
+                filereader = New System.IO.StreamReader(modulepath)
                 code = filereader.ReadToEnd()
                 filereader.Close()
                 vbscript.AddCode(code)
-                If supress = False Then updatebox("-Loaded " & ja, Color.Green, False)
+                If supress = False Then updatebox("-Loaded " & modulepath, Color.Green, False)
                 ' Each module is recorded as "path:path;".
-                modules.Add(ja & ":" & ja & ";")
+                modules.Add(modulepath & ":" & modulepath & ";")
             Catch ex As Exception
-                updatebox("-Error loading module " & ja, Color.Red, False)
+                updatebox("-Error loading module " & modulepath, Color.Red, False)
                 ' A file that fails to load is also removed from the stored list, so it is not
                 ' tried again.
                 Dim d As String = GetSetting("SH", "Minebot", "mods", "")
-                d = d.Replace(ja & ";", "")
+                d = d.Replace(modulepath & ";", "")
                 SaveSetting("SH", "Minebot", "mods", d)
             End Try
         End While
@@ -242,35 +242,27 @@ endd:
     Private Sub Socket_Connected(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockConnectedEventArgs) Handles Socket.Connected
         ' The handshake is 131 bytes: id 0 at byte 0, protocol byte 7 at byte 1, the name in bytes
         ' 2-65, mpass in bytes 66-129 and byte 130. Without mpass nothing is sent.
-        Dim PacketId(130) As Byte
+        Dim packet(130) As Byte
         Dim PlayerName(63) As Byte
         Dim mpassBytes(63) As Byte
-        Dim mpass_string As String
-        Dim bot_string As String
         If mpass = Nothing Then
             updatebox(" -- Not logged in -- ", Color.Red, False)
             Exit Sub
         End If
-        PacketId(0) = 0 ' 00
-        PacketId(1) = 7
+        packet(0) = 0 ' 00
+        packet(1) = 7
         ' PadRight(64) makes each field at least 64 characters and only the first 64 bytes are
         ' copied, so longer names are cut and shorter ones end in spaces.
         Array.Copy(getbytes(bname.PadRight(64)), 0, PlayerName, 0, 64)
         Array.Copy(getbytes(mpass.PadRight(64)), 0, mpassBytes, 0, 64)
 
-        mpass_string = getstring(PlayerName)
-        bot_string = getstring(mpassBytes)
 
-        mpass_string = mpass_string.Replace(" ", "")
-        bot_string = bot_string.Replace(" ", "")
+        Array.Copy(PlayerName, 0, packet, 2, PlayerName.Length)
+        Array.Copy(mpassBytes, 0, packet, 66, mpassBytes.Length)
 
+        packet(130) = &H7
 
-        Array.Copy(PlayerName, 0, PacketId, 2, PlayerName.Length)
-        Array.Copy(mpassBytes, 0, PacketId, 66, mpassBytes.Length)
-
-        PacketId(130) = &H7
-
-        Socket.Send(PacketId)
+        Socket.Send(packet)
     End Sub
 
     Private Sub Socket_DataArrival(ByVal sender As Object, ByVal e As Winsock_Orcas.WinsockDataArrivalEventArgs) Handles Socket.DataArrival
