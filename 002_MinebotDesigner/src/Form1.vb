@@ -10,7 +10,7 @@ Public Class Form1
     Dim bheight As Integer
     Dim mylist As New List(Of Panel)
     Public currentmaterial As String = ""
-    Dim mousedownm As Boolean = False
+    Dim dragmode As Boolean = False
     Dim filename As String
 
     Dim saved As Boolean = True
@@ -36,9 +36,8 @@ Public Class Form1
             If mylayer._blocks.Contains(currentmaterial, StringComparer.OrdinalIgnoreCase) Then
                 ClickToSelectBlockToolStripMenuItem.Text = currentmaterial
             Else
-                loadstuff()
+                recountcolors()
                 If mylayer._colors = 9 Then
-                    mylayer._colors = 9
                     For Each mybutton As Panel In mylayer._mylist
                         If LCase(blockb(mybutton.BackColor)) = LCase(mylayer._blocks(mylayer._colors)) Then
                             mybutton.BackColor = Color.Transparent
@@ -62,21 +61,21 @@ Public Class Form1
         End If
     End Sub
 
-    Public Sub loadstuff()
+    Public Sub recountcolors()
         Dim mylayer As Layer = layerlist.Item(currentlayer - 1)
-        Dim tmp(9) As String
+        Dim names(9) As String
         Dim counter As Integer = 0
         Dim colorcount As Integer = 1
         For y = 1 To mylayer._bheight
             For x = 1 To mylayer._bwidth
                 Dim litem As Panel = mylayer._mylist(counter)
                 Dim blockcolor As String = blockb(litem.BackColor)
-                Dim tmm As Boolean = False
-                For loke As Integer = 1 To 9
-                    If LCase(tmp(loke)) = LCase(blockcolor) Then tmm = True
+                Dim listed As Boolean = False
+                For slot As Integer = 1 To 9
+                    If LCase(names(slot)) = LCase(blockcolor) Then listed = True
                 Next
-                If Not tmm And colorcount <> 9 Then
-                    tmp(colorcount) = blockcolor
+                If Not listed And colorcount <> 9 Then
+                    names(colorcount) = blockcolor
                     colorcount += 1
                 End If
                 counter += 1
@@ -106,7 +105,7 @@ Public Class Form1
                 Full_panel.Size = New Point(16, 16)
                 Full_panel.Location = New Point(xstart, ystart)
                 AddHandler Full_panel.Click, AddressOf Panel_click
-                AddHandler Full_panel.MouseEnter, AddressOf Panel1_MouseEnter
+                AddHandler Full_panel.MouseEnter, AddressOf Panel_MouseEnter
                 AddHandler Full_panel.MouseClick, AddressOf Form1_MouseClick
                 Me.Controls.Add(Full_panel)
                 mylayer._mylist.Add(Full_panel)
@@ -340,8 +339,8 @@ Public Class Form1
     Private Sub NewToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewToolStripMenuItem.Click
         If Not saved Then
 
-            Dim k As MsgBoxResult = MsgBox("File not saved. Save now?", MsgBoxStyle.YesNoCancel, "Save File?")
-            Select Case k
+            Dim answer As MsgBoxResult = MsgBox("File not saved. Save now?", MsgBoxStyle.YesNoCancel, "Save File?")
+            Select Case answer
                 Case MsgBoxResult.Yes
                     If filename = Nothing Then 'hasn't been saved ever so outputs a savedialog
                         If SaveFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
@@ -385,8 +384,8 @@ Public Class Form1
     ''' <summary>
     ''' In drag mode a cell is painted as soon as the pointer enters it, with no button held.
     ''' </summary>
-    Private Sub Panel1_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If mousedownm Then
+    Private Sub Panel_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If dragmode Then
             saved = False
             Dim clickedpanel As Panel = CType(sender, Panel)
             clickedpanel.BackColor = blocka(currentmaterial)
@@ -395,11 +394,11 @@ Public Class Form1
     End Sub
 
     Private Sub ClickHereToActivateDragmodeToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClickHereToActivateDragmodeToolStripMenuItem.Click
-        If mousedownm Then
-            mousedownm = False
+        If dragmode Then
+            dragmode = False
             ClickHereToActivateDragmodeToolStripMenuItem.Text = "Click here to activate Dragmode"
         Else
-            mousedownm = True
+            dragmode = True
             ClickHereToActivateDragmodeToolStripMenuItem.Text = "Click here to deactivate Dragmode"
         End If
 
@@ -517,12 +516,12 @@ Public Class Form1
         Dim myline As String = ""
         Dim myreader = New System.IO.StreamReader(filename & ".txt")
 
-        Dim myfirstlayer = New Layer
+        Dim mylayer = New Layer
 
         Dim layercounter As Integer = 1
-        myfirstlayer._layernumber = layercounter
+        mylayer._layernumber = layercounter
 
-        layerlist.Add(myfirstlayer)
+        layerlist.Add(mylayer)
         currentlayer = 1
         ' The form stays disabled until the last file is read. A file that fails to load is shown.
         Me.Enabled = False
@@ -537,15 +536,15 @@ Public Class Form1
                             layercounter += 1
                             myreader = New System.IO.StreamReader(filename & "_" & layercounter & ".txt")
 
-                            myfirstlayer = New Layer
-                            myfirstlayer._layernumber = layercounter
+                            mylayer = New Layer
+                            mylayer._layernumber = layercounter
                             colorcount = 1
                             counter = 0
                             For n = 1 To 9
                                 blocks(n) = Nothing
                             Next
                             myline = ""
-                            layerlist.Add(myfirstlayer)
+                            layerlist.Add(mylayer)
                             currentlayer += 1
                             Continue Do
 
@@ -574,9 +573,9 @@ Public Class Form1
                     ' InStr is 1-based, so it equals the 0-based index just past the comma. For
                     ' "&12,8:" this is Substring(4, 6 - 4 - 1) = "8".
                     bwidth = CInt(myline.Substring(InStr(myline, ","), InStr(myline, ":") - InStr(myline, ",") - 1))
-                    myfirstlayer._bheight = bheight
-                    myfirstlayer._bwidth = bwidth
-                    Generate_Form(myfirstlayer._bwidth, myfirstlayer._bheight)
+                    mylayer._bheight = bheight
+                    mylayer._bwidth = bwidth
+                    Generate_Form(mylayer._bwidth, mylayer._bheight)
                 ElseIf myline.StartsWith("#") Then
                     ' Palette lines fill slots from 1 in file order, matching the digits in the rows.
                     blocks(colorcount) = myline.Substring(1, myline.Length - 1)
@@ -597,13 +596,13 @@ Public Class Form1
                     Continue Do
 
                 Else
-                    myfirstlayer._blocks = blocks.Clone()
-                    myfirstlayer._colors = colorcount - 1
+                    mylayer._blocks = blocks.Clone()
+                    mylayer._colors = colorcount - 1
 
 
                     ' This reads exactly bwidth characters from each row line. The cell index keeps
                     ' running across rows, matching the row-major order Generate_Form built.
-                    For b As Integer = 0 To myfirstlayer._bwidth - 1
+                    For b As Integer = 0 To mylayer._bwidth - 1
                         Dim c As String = myline.Substring(b, 1)
                         ' After this a space is an empty string, which the guard below skips, so a
                         ' blank cell keeps its default back color.
@@ -612,17 +611,17 @@ Public Class Form1
 
                             Case " "
 
-                                myfirstlayer._mylist(counter).BackColor = Color.Transparent
+                                mylayer._mylist(counter).BackColor = Color.Transparent
                             Case "S"
-                                myfirstlayer._mylist(counter).BackColor = Color.Transparent
+                                mylayer._mylist(counter).BackColor = Color.Transparent
                             Case "X"
-                                myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(1))
+                                mylayer._mylist(counter).BackColor = blocka(mylayer._blocks(1))
 
 
                             Case Else
                                 ' The digit character is used as a slot index, so "3" paints with the
                                 ' third "#" block.
-                                If Not c = Nothing Then myfirstlayer._mylist(counter).BackColor = blocka(myfirstlayer._blocks(CStr(c)))
+                                If Not c = Nothing Then mylayer._mylist(counter).BackColor = blocka(mylayer._blocks(c))
 
                         End Select
 
@@ -680,7 +679,7 @@ Public Class Form1
         bheight = 0
         mylist = New List(Of Panel)
         currentmaterial = ""
-        mousedownm = False
+        dragmode = False
         saved = True
         colors = 0
         ReDim blocks(9)
@@ -743,8 +742,8 @@ Public Class Form1
 
         currentlayer -= 1
 
-        For Each non As Layer In layerlist
-            non._layernumber = layerlist.IndexOf(non) + 1
+        For Each remaining As Layer In layerlist
+            remaining._layernumber = layerlist.IndexOf(remaining) + 1
 
         Next
 
@@ -836,10 +835,10 @@ Public Class Form1
     ''' </summary>
     Private Sub Form1_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseClick
         If e.Button = MouseButtons.Right Then
-            If Not mousedownm Then
-                mousedownm = True
+            If Not dragmode Then
+                dragmode = True
             Else
-                mousedownm = False
+                dragmode = False
             End If
         End If
     End Sub
