@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 5's jobs through Main: the owner types at the Console, players (Player2) chat, and the
+''' The bot's commands through Main: the owner types at the Console, players (Player2) chat, and the
 ''' server stand-in holds the level. Blocks are read back in wire order (x, height, z).
 ''' </summary>
 Public Class CommandTests
